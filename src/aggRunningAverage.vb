@@ -1,0 +1,74 @@
+''' <summary>
+''' Each new value is averaged with the result so far, not with all values, so later values weigh
+''' more than earlier ones.
+''' </summary>
+Public Class aggRunningAverage
+    Inherits clsAggregation
+
+    Public Overrides Function Name() As String
+        Return "Running Average"
+    End Function
+
+    Public Overrides Function Description() As String
+        Return "Combines all pairs as a running average."
+    End Function
+
+    Public Overrides Function Key() As String
+        Return "RUNNINGAVERAGE"
+    End Function
+
+    Public Overrides Function Base(bDirection As ctcDirection, Optional ByRef cCol As colWeightedList = Nothing, Optional ByRef bFlag As Boolean = False) As Double
+        'This function specifically requests any data structures your function might need to calculate a SingleValue
+        'In cCol, return any data structure you want. It will be the same object passed into your SingleValue function.
+        'Be sure to follow similar structure in all the clsAggregation functions:
+        '************************************************************************************************************
+        '   If a function needs the colWeightedList to calculate a SingleValue, implement as follows:
+        '       Base:        cCol = New colWeightedList
+        '       Combine:     cCol.Add(xValue)
+        '       SingleValue: cCol.GetWeight(dValue)
+        '       Finish:      .get whatever lists you need as results, do calculations from that data, show result, then:  cCol.Clear() 
+        '
+        '   If a function needs just central(mean) or mode, assign char objCentralType:
+        '       Plugin initialization: can choose Central.mode,Central.mean,Central.both
+        '       Combine:   
+        '               ' if bMean then dBase = dBase + Value2 Else MinMax(dMax,dMin,Value2)
+        '               ' if bMode then cCol.Add(xValue)
+        '       Finish:
+        '               mean is  Value1/iCount
+        '               and/or modes available as cCol.getlist()  or  Array.Sort(cCol.GetHighWeightedValues(2))
+        '       '***2011.0729 get(2) was not working,had to be nonextension sort command without the "2". I fixed it; should work now.
+        '************************************************************************************************************
+        Return 0.0
+    End Function
+
+    Public Overrides Function SingleValue(bDirection As ctcDirection, Optional ByVal dBaseVal As Double = 0.0, Optional ByRef cCol As colWeightedList = Nothing, Optional ByRef bFlag As Boolean = False) As Double
+        'SingleValue can be used to change the value before it gets to Combine.
+        'you might want to do something like eliminate negatives, make sure numbers are in a certain range, or minimize the effect of outliers
+        Return dBaseVal
+    End Function
+
+    Public Overrides Sub Combine(bDirection As ctcDirection, ByRef Value1 As Double, ByRef Value2 As Double, Optional ByRef Value3 As Double = 0.0, Optional ByRef cCol As colWeightedList = Nothing, Optional ByRef bFlag As Boolean = False)
+        bFlag = False
+
+        ' Zeros are skipped, and the first nonzero value starts the average as it is.
+        If Value1 = 0 Then
+            If Value2 = 0 Then
+                Value1 = 0
+            Else
+                Value1 = Value2
+            End If
+        Else
+            If Value2 = 0 Then
+                Value1 = Value1
+            Else
+                ' For example, 2, 4, 6 gives 3 and then 4.5, while their mean is 4. The latest
+                ' value always carries half the weight.
+                Value1 = (Value1 + Value2) / 2
+            End If
+        End If
+    End Sub
+
+    Public Overrides Sub Finish(bDirection As ctcDirection, ByRef Value1 As Double, ByRef Value2 As Double, Optional ByRef Value3 As Double = 0.0, Optional ByRef cCol As colWeightedList = Nothing, Optional ByRef bFlag As Boolean = False)
+
+    End Sub
+End Class
