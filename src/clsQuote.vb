@@ -13,6 +13,12 @@ Partial Public Class clsQuote
         Low = dLow
         Volume = dVolume
     End Sub
+    ''' <summary>
+    ''' Sets the timestamp from a string read with the invariant culture, e.g. "2011-07-29 09:30:00".
+    ''' </summary>
+    Public Sub SetTimestamp(sTimestamp As String)
+        m_Date = DateTime.Parse(sTimestamp, Globalization.CultureInfo.InvariantCulture)
+    End Sub
 
 
     Public Property Timestamp() As DateTime

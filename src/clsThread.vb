@@ -84,7 +84,7 @@ eh:
         End Get
         Set(ByVal Value As Object)
             If index >= 0 And index < Me.m_Params.Count Then
-                Me.m_Params(index) = Value
+                Me.m_Params(index) = New KeyValuePair(Of String, Object)(Me.m_Params(index).Key, Value)
             Else
                 Me.paramAdd("param" & CStr(index), Value)
             End If
@@ -101,7 +101,7 @@ eh:
             Dim index As Integer
             index = Me.paramGetIndex(sName)
             If index >= 0 And index < Me.m_Params.Count Then
-                Me.m_Params(index) = Value
+                Me.m_Params(index) = New KeyValuePair(Of String, Object)(Me.m_Params(index).Key, Value)
             Else
                 Me.paramAdd(sName, Value)
             End If

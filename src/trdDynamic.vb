@@ -95,7 +95,7 @@ Public Class trdDynamic
             End Select
             ' sleep
             System.Threading.Thread.Sleep(100) ' wake up every 100ms to check
-        Loop
+        Loop Until Me.State() And Threading.ThreadState.AbortRequested ' under Mono, On Error swallows Stop's abort
     End Sub
     Private Sub ProcessMessage(ByVal index As Integer, ByVal sMsg As String)
         Dim sMs() As String
