@@ -252,6 +252,7 @@ Public Class colPlugins
               ' Automatically assigns to App.Threads
               Dim t As New trdDynamic(m_Available(iIndex).Value, App.Threads)
               App.Threads.Add(t)
+              Return True
 
             ' Aggregation plugins start nothing here.
             ElseIf .PluginType = ePluginType.Aggregation Then
@@ -274,6 +275,7 @@ Public Class colPlugins
                 kvp.Value.Initialize(Me)
                 m_Loaded.Add(kvp)
                 .Instances += 1
+                Return True
 
               End If
 
@@ -292,7 +294,7 @@ Public Class colPlugins
       ' Errors are written to the console and not rethrown.
       Console.WriteLine("PLUGIN """ & sKey & """ ERROR: " & ex.Message)
     End Try
-
+    Return False
 
   End Function
   ''' <summary>

@@ -56,6 +56,7 @@ End Enum
 Public Enum ePluginType
     Thread = 1
     Aggregation = 2
+    Service = 3
 End Enum
 #Region "--- Enumeration: eConsoleMessageType ---"
 ' Bit pattern, so we make allow more complex filters.
