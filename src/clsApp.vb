@@ -18,11 +18,11 @@ Public Class clsApp
         ' The cap of m_MaxConsoleLength entries is checked only here, when messages are read,
         ' never when they are added.
         If iLength > m_MaxConsoleLength Then
-            Array.ConstrainedCopy(m_ConsoleMessages, 1, m_ConsoleMessages, 0, iLength - m_MaxConsoleLength)
-            Array.Resize(m_ConsoleMessages, m_ConsoleMessages.Length - 1)
+            Array.ConstrainedCopy(m_ConsoleMessages, iLength - m_MaxConsoleLength, m_ConsoleMessages, 0, m_MaxConsoleLength)
+            Array.Resize(m_ConsoleMessages, m_MaxConsoleLength)
         End If
 
-        Return Join(m_ConsoleMessages, ControlChars.CrLf)
+        Return String.Join(ControlChars.CrLf, Array.ConvertAll(m_ConsoleMessages, Function(m) m.Message))
     End Function
 End Class
 
