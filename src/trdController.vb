@@ -58,7 +58,7 @@ Public Class trdController
             Else
                 sMs = Split(sMsg, " ")
                 sMs(1) = CStr(CInt(sMs(1)) + 1)
-                Me.Links(1).MessagesOut.Enqueue(sMs(0) & " " & sMs(1))
+                Me.Links(index).MessagesOut.Enqueue(sMs(0) & " " & sMs(1))
             End If
         End If
     End Sub

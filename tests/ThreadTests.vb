@@ -59,7 +59,7 @@ Public Class ThreadTests
             second.MessagesOut.Enqueue("A")
             Assert.Equal("Actrl", NextMessage(second))
             second.MessagesOut.Enqueue("ping 1")
-            Assert.Equal("ping 2", NextMessage(first))
+            Assert.Equal("ping 2", NextMessage(second))
         Finally
             first.Shutdown()
             If second IsNot Nothing Then second.Shutdown()
