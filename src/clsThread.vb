@@ -127,7 +127,8 @@ eh:
         Return -1
     End Function
     ''' <summary>
-    ''' Should be called once thread spawned
+    ''' Should be called once thread spawned; colThreader.Add calls it, so that a subclass's own
+    ''' constructor has run before its Main.
     ''' </summary>
     Public Sub Start()
         Me.m_Thread.Start()
@@ -186,7 +187,6 @@ eh:
         Me.m_Port = pAssembly.ListenPort
         Me.m_Params = New List(Of KeyValuePair(Of String, Object))
         Me.m_Thread = New Threading.Thread(New Threading.ThreadStart(AddressOf Me.Main))
-        Me.Start()
     End Sub
     ''' <summary>
     ''' Default constructor that will accept the authentication stream.
@@ -200,7 +200,6 @@ eh:
         Me.m_Port = port
         Me.m_Params = New List(Of KeyValuePair(Of String, Object))
         Me.m_Thread = New Threading.Thread(New Threading.ThreadStart(AddressOf Me.Main))
-        Me.Start()
     End Sub
 
 End Class

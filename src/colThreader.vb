@@ -1,7 +1,7 @@
 Public Class colThreader
     Private m_Threads As List(Of KeyValuePair(Of String, clsThread))
     ''' <summary>
-    ''' Adds an already-created thread to the threader
+    ''' Adds an already-created thread to the threader and starts it
     ''' </summary>
     Public Function Add(ByRef nT As clsThread) As Integer
         On Error GoTo eh
@@ -11,13 +11,14 @@ Public Class colThreader
         If Me.m_Threads.Count > 0 Then
             pT.Value.linkAdd(System.Net.Dns.GetHostName(), Me.m_Threads(0).Value.Port, ctlRole.Link, ctlPolarity.Out)
         End If
+        pT.Value.Start()
         Me.m_Threads.Add(pT)
         Return Me.m_Threads.IndexOf(pT)
 eh:
         Return -1
     End Function
     ''' <summary>
-    ''' Adds a new thread based on the supplied name and port.
+    ''' Adds and starts a new thread based on the supplied name and port.
     ''' </summary>
     Public Function Add(ByVal sName As String, ByVal port As Integer) As Integer
         On Error GoTo eh
@@ -26,6 +27,7 @@ eh:
         If Me.m_Threads.Count > 0 Then
             pT.Value.linkAdd(System.Net.Dns.GetHostName(), Me.m_Threads(0).Value.Port, ctlRole.Link, ctlPolarity.Out)
         End If
+        pT.Value.Start()
         Me.m_Threads.Add(pT)
         Return Me.m_Threads.IndexOf(pT)
 eh:

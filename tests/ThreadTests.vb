@@ -22,6 +22,21 @@ Public Class ThreadTests
         Return c.Links(0)
     End Function
 
+    ' A thread whose own constructor sets its field only after a while: its Main must not run before.
+    Private Class trdLate
+        Inherits clsThread
+        Private m_Word As String
+        Public Seen As String
+        Public Sub New(p As colThreader)
+            MyBase.New(p, "late")
+            Threading.Thread.Sleep(200)
+            m_Word = "set"
+        End Sub
+        Public Overrides Sub Main()
+            Seen = m_Word
+        End Sub
+    End Class
+
     <Fact>
     Public Sub ThreaderLinksEachThreadToTheFirstAndClearStopsThem()
         Dim threads As New colThreader
@@ -33,6 +48,11 @@ Public Class ThreadTests
             Assert.Equal(1, threads.GetIndex("second"))
             Assert.Same(threads(1), threads("second"))
             Assert.Equal(-1, threads.Add("third", 3260))
+
+            Dim late As New trdLate(threads)
+            Assert.Equal(2, threads.Add(late))
+            Assert.True(WaitFor(Function() (late.State() And Threading.ThreadState.Stopped) <> 0))
+            Assert.Equal("set", late.Seen)
         Finally
             Assert.True(threads.Clear())
         End Try
@@ -79,6 +99,8 @@ Public Class ThreadTests
             ctrl(7) = "x"
             Assert.Equal(2, ctrl.paramCount())
             Assert.Equal(1, ctrl.paramGetIndex("param7"))
+            ctrl(1) = "y"
+            Assert.Equal("y", ctrl("param7").Value)
             Assert.Equal(-1, ctrl.paramGetIndex("size"))
             ctrl("speed") = 6
             Assert.Equal(6, ctrl("speed").Value)
