@@ -149,6 +149,8 @@ Public Class colPlugins
       ' Outputs come back ByRef in the order key, name, description, limit, autostart, type, port.
       m.ReadHeader(key, name, desc, maxInstances, autoStart, pluginType, listenPort)
       Dim ppluginHeader As New clsPluginHeader(sFilename, name, key, sReturn, desc, maxInstances, autoStart, pluginType, listenPort)
+      ' Copies loaded before a new scan still count against the limit.
+      ppluginHeader.Instances = m_Loaded.FindAll(Function(l) l.Value.Key = key).Count
       Dim kvp As New KeyValuePair(Of String, clsPluginHeader)(key, ppluginHeader)
       m_Available.Add(kvp)
       ' Autostart runs during the scan, in folder order, before later DLLs are read.
@@ -334,9 +336,9 @@ Public Class colPlugins
 
   End Sub
   ''' <summary>
-  ''' Finds the header through the loaded object's late-bound Key. The count is lowered and Kill is
-  ''' called before the entry is removed, so index still points at it. If Kill throws, the count
-  ''' stays lowered and the entry stays listed.
+  ''' Finds the header through the loaded object's late-bound Key. Its count, where it is listed, is
+  ''' lowered and Kill is called before the entry is removed, so index still points at it. If Kill
+  ''' throws, the count stays lowered and the entry stays listed.
   ''' </summary>
   Private Sub removeLoaded(index As Integer)
 
@@ -345,11 +347,15 @@ Public Class colPlugins
 
     Dim sKey As String = m_Loaded(index).Value.Key
 
-    Dim kvpAvailable As KeyValuePair(Of String, clsPluginHeader) = m_Available(indexAvailable(sKey))
+    ' A new scan may no longer list the copy's plugin; then there is no count to lower.
+    Dim iAvailable As Integer = indexAvailable(sKey)
+    If iAvailable >= 0 Then
+      Dim kvpAvailable As KeyValuePair(Of String, clsPluginHeader) = m_Available(iAvailable)
 
-    With kvpAvailable.Value
-      .Instances -= 1
-    End With
+      With kvpAvailable.Value
+        .Instances -= 1
+      End With
+    End If
 
     Unload(index)
     m_Loaded.Remove(m_Loaded(index))

@@ -51,6 +51,11 @@ Public Class PluginTests
             Assert.StartsWith("console", Assert.Single(App.Plugins.Loaded).Key)
             Assert.False(App.Plugins.Load("console"))
             Assert.Single(App.Plugins.Loaded)
+            ' A new scan keeps the loaded copy's count, so the autostart stays within the limit.
+            App.Plugins.populateAvailable(sPlugins)
+            Assert.Single(App.Plugins.Loaded)
+            header = App.Plugins.Available.Find(Function(p) p.Key = "console").Value
+            Assert.Equal(1, header.Instances)
 
             App.Plugins.Unload(0)
             Assert.Equal("console started" & vbCrLf & "console stopped", App.ConsoleMessages())
@@ -59,6 +64,10 @@ Public Class PluginTests
             Assert.Empty(App.Plugins.Loaded)
             Assert.True(App.Plugins.Load("console"))
             Assert.Equal(1, header.Instances)
+            ' A scan of a folder without the plugin leaves the copy no header; it still unloads.
+            App.Plugins.populateAvailable(IO.Directory.CreateDirectory(IO.Path.Combine(sPlugins, "none")).FullName)
+            App.Plugins.clearLoaded()
+            Assert.Empty(App.Plugins.Loaded)
         Finally
             StopApp(App)
         End Try
