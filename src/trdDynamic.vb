@@ -13,12 +13,10 @@ Public Class trdDynamic
     Private Sub DynKill()
         If m_DynObj IsNot Nothing Then
             m_DynObj.Kill()
-            m_DynObj = Nothing
         End If
         If m_Asm IsNot Nothing Then
             m_Asm = Nothing
         End If
-        Me.OpState = ctOpState.Offline
     End Sub
     Private Sub DynSpawn()
         Try
@@ -29,6 +27,7 @@ Public Class trdDynamic
             Console.WriteLine(Me.m_Assembly.Key & ">" & vbTab & _
                 "Unable to spawn: " & _
                 ex.Message)
+            Me.OpState = ctOpState.Error
         End Try
     End Sub
     Public Overrides Sub Main()
@@ -85,6 +84,7 @@ Public Class trdDynamic
                     Console.WriteLine(Me.m_Assembly.Key & ">" & vbTab & "dyn.Killing")
                     If Not (Me.m_DynObj Is Nothing) Then
                         If Me.m_DynObj.DoneKill Then
+                            Me.m_DynObj = Nothing
                             Me.OpState = ctOpState.Offline
                         End If
                     Else
