@@ -181,7 +181,7 @@ eh:
     Public Sub New(ByRef p As colThreader, ByVal pAssembly As clsPluginHeader)
         Me.m_OpState = ctOpState.Initializing
         m_Assembly = pAssembly
-        FriendInit(LocalNonLoopbackIP(), pAssembly.ListenPort, "A") ' request key
+        FriendInit(LocalNonLoopbackIP(), pAssembly.ListenPort, TC_AUTHENTICATE) ' request key
         Parent = p
         Me.m_Name = pAssembly.Name
         Me.m_Port = pAssembly.ListenPort
