@@ -13,7 +13,6 @@ Public Class clsApp
         m_ConsoleMessages(iCount) = New clsAppConsoleMessage(sMessage, eCMType)
     End Sub
     Public Function ConsoleMessages() As String
-        Dim iCount As Long = UBound(m_ConsoleMessages)
         Dim iLength As Long = m_ConsoleMessages.Length
         ' The cap of m_MaxConsoleLength entries is checked only here, when messages are read,
         ' never when they are added.

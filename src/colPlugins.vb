@@ -262,7 +262,6 @@ Public Class colPlugins
             Else
 
               ' ePluginType.Service
-              Dim sError As String = ""
               ' LoadFrom with an already-loaded path returns that same assembly.
               Dim A As Reflection.Assembly = Reflection.Assembly.LoadFrom(m_Available(iIndex).Value.Filename)
               Dim coPlugin As Object
