@@ -148,10 +148,10 @@ Public Class colPlugins
       Dim name As String, key As String, desc As String, maxInstances As Integer, autoStart As Boolean, pluginType As ePluginType, listenPort As Integer
       ' Outputs come back ByRef in the order key, name, description, limit, autostart, type, port.
       m.ReadHeader(key, name, desc, maxInstances, autoStart, pluginType, listenPort)
-      Dim ppluginHeader As New clsPluginHeader(sFilename, name, key, sReturn, desc, maxInstances, autoStart, pluginType, listenPort)
+      Dim pluginHeader As New clsPluginHeader(sFilename, name, key, sReturn, desc, maxInstances, autoStart, pluginType, listenPort)
       ' Copies loaded before a new scan still count against the limit.
-      ppluginHeader.Instances = m_Loaded.FindAll(Function(l) l.Value.Key = key).Count
-      Dim kvp As New KeyValuePair(Of String, clsPluginHeader)(key, ppluginHeader)
+      pluginHeader.Instances = m_Loaded.FindAll(Function(l) l.Value.Key = key).Count
+      Dim kvp As New KeyValuePair(Of String, clsPluginHeader)(key, pluginHeader)
       m_Available.Add(kvp)
       ' Autostart runs during the scan, in folder order, before later DLLs are read.
       If autoStart Then Load(key)
