@@ -166,7 +166,7 @@ eh:
         System.Threading.Thread.Sleep(millisecondsTimeout)
     End Sub
     ''' <summary>
-    ''' Causes current executing thread to sleap for a given time.
+    ''' Causes current executing thread to sleep for a given time.
     ''' </summary>
     Public Overloads Sub Sleep(ByVal timeout As TimeSpan)
         System.Threading.Thread.Sleep(timeout)

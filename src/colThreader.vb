@@ -56,7 +56,7 @@ eh:
         Return Me.m_Threads.Count
     End Function
     ''' <summary>
-    ''' Search for index of thread-parameter with given key; -1 => not found.
+    ''' Search for index of thread with given name; -1 => not found.
     ''' </summary>
     Public Function GetIndex(ByVal sName As String) As Integer
         Dim i As Integer
