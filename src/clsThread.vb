@@ -144,7 +144,9 @@ eh:
     ''' </summary>
     Public Sub [Stop]()
         Dim lnk As clsLink
-        For Each lnk In Me.Links : lnk.Shutdown() : Next
+        SyncLock Links
+            For Each lnk In Me.Links : lnk.Shutdown() : Next
+        End SyncLock
         Me.m_Thread.Abort()
     End Sub
     ''' <summary>
